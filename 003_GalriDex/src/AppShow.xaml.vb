@@ -4,7 +4,7 @@ Imports System.IO
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
-Imports MX.WPF.Controls
+Imports BRINOFEN.WPF.Controls
 Imports GalriDex.Core
 Imports System.Net
 
