@@ -45,7 +45,7 @@ Partial Public Class Application
             WriteLog("开始执行登录")
 
 
-            Dim thbLogin As New Threading.Thread(AddressOf MXCO.CheckLogin)
+            Dim thbLogin As New System.Threading.Thread(AddressOf MXCO.CheckLogin)
             thbLogin.Start()
 
 

@@ -152,7 +152,7 @@ Class MainWindow
     ''' through ShowApps and its Dispatcher.Invoke.
     ''' </summary>
     Private Sub InitContent()
-        Dim thlocalApp As New Threading.Thread(Sub()
+        Dim thlocalApp As New System.Threading.Thread(Sub()
                                                     GetLocalApps()
                                                 End Sub)
         thlocalApp.Start()
