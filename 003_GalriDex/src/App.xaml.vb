@@ -14,6 +14,7 @@ Partial Public Class Application
     ' 可以在此文件中进行处理。
     Protected Overrides Sub OnStartup(e As StartupEventArgs)
         Try
+            NorreLix_Url = Configuration.ConfigurationManager.AppSettings("NorreLix_Url")
             AddHandler Me.DispatcherUnhandledException, AddressOf Current_DispatcherUnhandledException
             AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf CurrentDomain_UnhandledException
 
@@ -33,6 +34,8 @@ Partial Public Class Application
             WriteLog("从注册表获取配置信息")
             setInfo = SetInfo.GetRegInfo
             WriteLog("成功获取注册表信息")
+            WriteLog("开始配置皮肤")
+            ApplySkin()
             If e.Args.Length = 1 AndAlso e.Args(0) = "autostart" Then
 
             Else
@@ -49,8 +52,6 @@ Partial Public Class Application
             thbLogin.Start()
 
 
-            WriteLog("开始配置皮肤")
-            ApplySkin()
             WriteLog("初始化完成，进入系统")
             PrintTask.PrintAccept.APPPath = System.AppDomain.CurrentDomain.BaseDirectory
             isAppLoad = True

@@ -140,14 +140,14 @@ Public Class AppShow
 
     Private Sub ShowProcess(per As Double)
         Dim process As Double = per
-        Dim tWidth As Double = Me.ActualWidth * process
-        If tWidth > Me.ActualWidth Then
-            tWidth = Me.ActualWidth
-        End If
         bdPro_Width_info.Dispatcher.Invoke(Sub()
                                                bdPro_Width_info.Text = Math.Round(process * 100, 2).ToString("#,##0.00")
                                            End Sub)
         bdPro_Width.Dispatcher.Invoke(Sub()
+                                          Dim tWidth As Double = Me.ActualWidth * process
+                                          If tWidth > Me.ActualWidth Then
+                                              tWidth = Me.ActualWidth
+                                          End If
                                           bdPro_Width.Width = tWidth
                                       End Sub)
 

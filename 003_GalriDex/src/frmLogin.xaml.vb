@@ -21,8 +21,7 @@ Public Class frmLogin
     ''' 开始登陆
     ''' </summary>
     Private Sub btnLog_Click(sender As Object, e As RoutedEventArgs)
-        ' The user code always comes from the shared account info, never from what tbUserCode
-        ' shows.
+        ' The user code comes from the shared account info, which tbUserCode is bound to.
         BeginLogin(Core.modstd.accInfo.UserCode, tbPWD.Password)
     End Sub
 
