@@ -24,9 +24,7 @@ Public Class PrintAccept
         Try
             If conn.State <> ConnectionState.Disconnected Then Return
             conn.Headers("UserID") = userID
-            conn.Start().ContinueWith(Sub(t)
-                                          If t.IsFaulted Then ShowLog("云打印连接失败：" & t.Exception.GetBaseException().Message)
-                                      End Sub)
+            LogFailure(conn.Start(), "云打印连接失败：")
         Catch ex As Exception
             ShowLog("云打印连接失败：" & ex.Message)
         End Try
@@ -35,12 +33,16 @@ Public Class PrintAccept
     ''' <summary>告诉服务器该用户仍在线。</summary>
     Public Sub ActiveServer(userID As String)
         Try
-            hub.Invoke("ActiveServer", userID).ContinueWith(Sub(t)
-                                                                If t.IsFaulted Then ShowLog("云打印保持连接失败：" & t.Exception.GetBaseException().Message)
-                                                            End Sub)
+            LogFailure(hub.Invoke("ActiveServer", userID), "云打印保持连接失败：")
         Catch ex As Exception
             ShowLog("云打印保持连接失败：" & ex.Message)
         End Try
+    End Sub
+
+    Private Shared Sub LogFailure(work As Task, what As String)
+        work.ContinueWith(Sub(t)
+                              If t.IsFaulted Then ShowLog(what & t.Exception.GetBaseException().Message)
+                          End Sub)
     End Sub
 
     Public Sub CutConn()

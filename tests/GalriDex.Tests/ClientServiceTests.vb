@@ -25,6 +25,22 @@ Public Class ClientServiceTests
     End Sub
 
     <Fact>
+    Public Sub GetTenantsAsync_GivesTheUsersTenants()
+        Dim result As String = Nothing
+        Dim done As New Threading.ManualResetEvent(False)
+        Dim svc As New ExService
+        AddHandler svc.GetTenantsCompleted, Sub(sender As Object, e As GetTenantsCompletedEventArgs)
+                                                result = e.Result
+                                                done.Set()
+                                            End Sub
+        svc.GetTenantsAsync("alice", "alice-pass")
+        Assert.True(done.WaitOne(10000))
+        Dim tenants = New Web.Script.Serialization.JavaScriptSerializer().Deserialize(Of List(Of TenantInfo))(result)
+        Assert.Equal({1001L, 1002L}, tenants.Select(Function(t) t.TenantID))
+        Assert.Equal("North Office", tenants(0).TenantName)
+    End Sub
+
+    <Fact>
     Public Sub GetAppsAsync_GivesAppsNewerThanTheDate_OrAnErrorWhenTheServiceIsDown()
         Dim apps As List(Of Client_App) = Nothing
         Dim done As New Threading.ManualResetEvent(False)
