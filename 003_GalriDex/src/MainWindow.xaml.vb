@@ -42,7 +42,7 @@ Class MainWindow
                 ShowConn()
             Case AC_ConnState.connecting '连接中
                 ShowConnLoad()
-            Case AC_ConnState.unconnect '已离网
+            Case AC_ConnState.unconnect, AC_ConnState.NoConn '已离网
                 ShowUnConn()
         End Select
         ShowTenants()
