@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.IO.Compression
+Imports System.Xml.Linq
 Imports GalriDex.Core
 Imports Xunit
 
@@ -36,5 +37,18 @@ Public Class ProgramTests
         ZipOper.UnZipFile(Path.Combine(work, "app.zip"), Path.Combine(work, "out", "new"))
         Assert.Equal("package", File.ReadAllText(Path.Combine(work, "out", "new", "setup.msi")))
         Assert.Equal("notes", File.ReadAllText(Path.Combine(work, "out", "new", "sub", "readme.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub BannerButtonDataGetMe_ReadsTheAttributesAndOnlyExactTrueShowsCustom()
+        Dim data As BannerButtonData = BannerButtonData.GetMe(
+            XElement.Parse("<Button Title=""Print"" imgKey=""print.png"" tag=""GalriDexPrint"" isCustomShow=""True""/>"))
+        Assert.Equal("Print", data.Title)
+        Assert.Equal("print.png", data.imgKey)
+        Assert.Equal("GalriDexPrint", data.tag)
+        Assert.True(data.isCustomShow)
+
+        Assert.False(BannerButtonData.GetMe(XElement.Parse("<Button Title=""a"" imgKey=""b"" tag=""c"" isCustomShow=""true""/>")).isCustomShow)
+        Assert.False(BannerButtonData.GetMe(XElement.Parse("<Button Title=""a"" imgKey=""b"" tag=""c""/>")).isCustomShow)
     End Sub
 End Class
