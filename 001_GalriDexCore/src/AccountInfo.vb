@@ -38,6 +38,8 @@ Public Class AccountInfo
         If Me.isRember Then
             RegOper.SetRegValue(regPath, "UserCode", Me.UserCode)
             RegOper.SetRegValue(regPath, "PWD", ProtectPwd(Me.PWD))
+        Else
+            RegOper.DeleteKey(regPath, "PWD")
         End If
         RegOper.SetRegValue(regPath, "isAutoLogin", Me.isAutoLogin)
         RegOper.SetRegValue(regPath, "isRember", Me.isRember)

@@ -2,7 +2,7 @@ Imports System.Text
 Imports System.Security.Cryptography
 
 Public Class JMOper
-#Region "    三  重（有数据丢失）"
+#Region "    三  重"
     Public Shared Function decrypt(cipherText As String, key As String) As String
         Dim RijndaelCipher As New RijndaelManaged()
         Dim plainText As Byte(), Salt As Byte()
@@ -15,7 +15,7 @@ Public Class JMOper
         Salt = md5Hash.ComputeHash(Encoding.Unicode.GetBytes("!Print#Client!"))
 
         RijndaelCipher.Mode = CipherMode.ECB   ' hard-代替掉默认  CipherMode.CBC 
-        RijndaelCipher.Padding = PaddingMode.None
+        RijndaelCipher.Padding = PaddingMode.ANSIX923
         Dim decryptor = RijndaelCipher.CreateDecryptor(saltData, Salt)
         plainText = decryptor.TransformFinalBlock(cipherData, 0, cipherData.Length)
         Return Encoding.Unicode.GetString(plainText)

@@ -30,7 +30,7 @@ Public Class SetInfo
     Public Sub SetRegInfo()
         RegOper.SetRegValue(regPath, "isAutoStart", Me.isAutoStart)
         If Me.isAutoStart Then
-            RegOper.SetRegValue("Software\Microsoft\Windows\CurrentVersion\Run", "GalriDex", System.Diagnostics.Process.GetCurrentProcess().MainModule.FileName & " autostart") '--开机自动
+            RegOper.SetRegValue("Software\Microsoft\Windows\CurrentVersion\Run", "GalriDex", """" & System.Diagnostics.Process.GetCurrentProcess().MainModule.FileName & """ autostart") '--开机自动
         Else
             RegOper.DeleteKey("Software\Microsoft\Windows\CurrentVersion\Run", "GalriDex") '--删除开机自动
         End If

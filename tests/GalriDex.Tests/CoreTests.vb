@@ -21,7 +21,7 @@ Public Class CoreTests
         Assert.True(back.isRember)
         Assert.False(back.isAutoLogin)
 
-        Registry.CurrentUser.DeleteSubKeyTree(accountPath, False)
+        ' Turning remember off later deletes the password saved above.
         acc = New AccountInfo With {.UserCode = "bob", .PWD = "hidden", .isRember = False, .isAutoLogin = True}
         acc.SetRegInfo()
         back = AccountInfo.GetRegInfo()
@@ -39,7 +39,8 @@ Public Class CoreTests
         Assert.True(sett.isOnTaskBar)
         Assert.False(sett.isOutWhenClose)
         Assert.Equal("Default", sett.UseSkin)
-        Assert.EndsWith(" autostart", RegOper.GetRegValue(runPath, "GalriDex"))
+        Assert.EndsWith(""" autostart", RegOper.GetRegValue(runPath, "GalriDex"))
+        Assert.StartsWith("""", RegOper.GetRegValue(runPath, "GalriDex"))
 
         sett.isAutoStart = False
         sett.UseSkin = "Blue"
@@ -51,8 +52,9 @@ Public Class CoreTests
     End Sub
 
     <Fact>
-    Public Sub JMOperEncrypt_DependsOnInputAndKeyOnly()
+    Public Sub JMOperEncrypt_DependsOnInputAndKeyOnly_AndDecryptGivesTheTextBack()
         Dim first As String = JMOper.encrypt("pass123", "key-one")
+        Assert.Equal("pass123", JMOper.decrypt(first, "key-one"))
         Assert.Equal(first, JMOper.encrypt("pass123", "key-one"))
         Assert.NotEqual(first, JMOper.encrypt("pass123", "key-two"))
         Assert.NotEqual("pass123", first)
