@@ -5,7 +5,10 @@ Public Class RegOper
     Public Shared Function GetRegSubs(pRegPath As String) As String()
         Dim rgkCU As RegistryKey = CurrentUser
         Dim parentkey As RegistryKey = rgkCU.OpenSubKey(pRegPath, True)
-        Return parentkey.GetSubKeyNames
+        If parentkey Is Nothing Then Return New String() {}
+        Dim subs As String() = parentkey.GetSubKeyNames
+        parentkey.Close()
+        Return subs
     End Function
     Public Shared Function GetRegValue(pRegPath As String, key As String) As String
         Dim Value As String
@@ -22,6 +25,7 @@ Public Class RegOper
             Else
                 Value = keyvalue.ToString()
             End If
+            parentkey.Close()
         Catch ex As Exception
             Throw New Exception("访问注册表失败" & System.Environment.NewLine & ex.Message)
         End Try
@@ -33,6 +37,7 @@ Public Class RegOper
             Dim parentkey As RegistryKey = rgkCU.OpenSubKey(pRegPath, True)
             If parentkey Is Nothing Then Exit Sub
             parentkey.DeleteValue(Key, False)
+            parentkey.Close()
             rgkCU.Close()
         Catch ex As Exception
             Throw New Exception("删除注册表失败" & System.Environment.NewLine & ex.Message)
@@ -55,6 +60,7 @@ Public Class RegOper
                 parentkey = rgkCU.CreateSubKey(pRegPath)
             End If
             parentkey.SetValue(key, value)
+            parentkey.Close()
             rgkCU.Close()
         Catch ex As Exception
             Throw New Exception("写入注册表失败" & System.Environment.NewLine & ex.Message)
@@ -62,7 +68,9 @@ Public Class RegOper
     End Sub
     Public Shared Function isExistPath(regPath As String) As Boolean
         Dim rgkCU As RegistryKey = CurrentUser
-        If rgkCU.OpenSubKey(regPath) Is Nothing Then Return False
+        Dim key As RegistryKey = rgkCU.OpenSubKey(regPath)
+        If key Is Nothing Then Return False
+        key.Close()
         Return True
     End Function
 End Class
