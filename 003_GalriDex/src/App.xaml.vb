@@ -110,6 +110,7 @@ Partial Public Class Application
         Try
             Dim stylePath As String = modstd.SkinThemesPath & "\" & setInfo.UseSkin & "\Style.xaml"
             If Not File.Exists(stylePath) Then
+                If setInfo.UseSkin = "Default" Then Return "找不到您所选择的皮肤"
                 setInfo.UseSkin = "Default"
                 setInfo.SetRegInfo()
                 ApplySkin()

@@ -164,8 +164,8 @@ Class MainWindow
     Private Sub GetLocalApps()
 
         If IO.File.Exists(AppInfoPath) Then
-            Dim appStr As String = IO.File.ReadAllText(AppInfoPath)
             Try
+                Dim appStr As String = IO.File.ReadAllText(AppInfoPath)
                 Dim jssz As New Web.Script.Serialization.JavaScriptSerializer
                 apps = jssz.Deserialize(Of List(Of Client_App))(appStr)
                 If apps.Count > 0 Then

@@ -84,6 +84,7 @@ Public Class frmLogin
                                                  Me.Close()
                                              Catch ex As Exception
                                                  modstd.WriteLog("获取登录失败" & ex.Message)
+                                                 MXLoading.HideLoading(Layout)
                                                  MessageBox.Show(ex.Message)
                                              End Try
                                          End Sub
