@@ -100,6 +100,9 @@ Public Class AppShow
 
 
         Catch ex As Exception
+            Layout.Dispatcher.Invoke(Sub()
+                                        MXLoading.HideLoading(Layout)
+                                     End Sub)
             MessageBox.Show(ex.Message)
         End Try
     End Sub
@@ -111,6 +114,7 @@ Public Class AppShow
 
 
     Private Function DownLoadFile() As String
+        Dim tStream As Stream = Nothing, outStream As Stream = Nothing
         Try
             Dim tWebRequest As WebRequest = WebRequest.Create(Core.modstd.NorreLix_Url & App.DownUrl)
 
@@ -118,14 +122,14 @@ Public Class AppShow
             Dim FileLength As Long = tWebResponse.ContentLength
             If Not Directory.Exists(modstd.AppPath & "/TempFiles") Then Directory.CreateDirectory(modstd.AppPath & "/TempFiles")
             Dim FileName As String = modstd.AppPath & "/TempFiles/" & Guid.NewGuid.ToString() & ".zip"
-            Dim tStream As Stream = tWebResponse.GetResponseStream()
-            Dim outStream As Stream = New FileStream(FileName, FileMode.Create)
+            tStream = tWebResponse.GetResponseStream()
+            outStream = New FileStream(FileName, FileMode.Create)
             Dim content(1024) As Byte
             Dim size As Integer = tStream.Read(content, 0, content.Length)
             Dim Process As Double = 0
             While size > 0
                 outStream.Write(content, 0, size)
-                Process += size / FileLength
+                If FileLength > 0 Then Process += size / FileLength
                 ShowProcess(Process)
                 size = tStream.Read(content, 0, content.Length)
             End While
@@ -133,6 +137,8 @@ Public Class AppShow
             outStream.Close()
             Return FileName
         Catch ex As Exception
+            If outStream IsNot Nothing Then outStream.Close()
+            If tStream IsNot Nothing Then tStream.Close()
             MessageBox.Show("下载安装包失败，请检查您的网络！")
             Return ""
         End Try
