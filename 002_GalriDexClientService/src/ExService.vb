@@ -28,6 +28,7 @@ Public Class ExService
             AddHandler swc.gotoUrlCompleted, Sub(sender As Object, e As gotoUrlCompletedEventArgs)
                                                  If e.Error IsNot Nothing Then
                                                      OpenUrl(NorreLix_Url)
+                                                     swc.Abort()
                                                      Exit Sub
                                                  End If
                                                  Dim s = e.Result
@@ -35,6 +36,7 @@ Public Class ExService
                                                  ' home page.
                                                  If s.StartsWith("/UseCookie") = False Then
                                                      OpenUrl(NorreLix_Url)
+                                                     swc.Close()
                                                      Exit Sub
                                                  End If
                                                  OpenUrl(NorreLix_Url & s)
