@@ -126,11 +126,11 @@ Public Class AppShow
             outStream = New FileStream(FileName, FileMode.Create)
             Dim content(1024) As Byte
             Dim size As Integer = tStream.Read(content, 0, content.Length)
-            Dim Process As Double = 0
+            Dim progress As Double = 0
             While size > 0
                 outStream.Write(content, 0, size)
-                If FileLength > 0 Then Process += size / FileLength
-                ShowProcess(Process)
+                If FileLength > 0 Then progress += size / FileLength
+                ShowProgress(progress)
                 size = tStream.Read(content, 0, content.Length)
             End While
             tStream.Close()
@@ -144,13 +144,12 @@ Public Class AppShow
         End Try
     End Function
 
-    Private Sub ShowProcess(per As Double)
-        Dim process As Double = per
+    Private Sub ShowProgress(progress As Double)
         bdPro_Width_info.Dispatcher.Invoke(Sub()
-                                               bdPro_Width_info.Text = Math.Round(process * 100, 2).ToString("#,##0.00")
+                                               bdPro_Width_info.Text = Math.Round(progress * 100, 2).ToString("#,##0.00")
                                            End Sub)
         bdPro_Width.Dispatcher.Invoke(Sub()
-                                          Dim tWidth As Double = Me.ActualWidth * process
+                                          Dim tWidth As Double = Me.ActualWidth * progress
                                           If tWidth > Me.ActualWidth Then
                                               tWidth = Me.ActualWidth
                                           End If

@@ -333,9 +333,9 @@ Class MainWindow
     End Sub
 
     Private Sub mmns_About_Click(sender As Object, e As System.Windows.RoutedEventArgs)
-        Dim naboutofo As New frmAbout
-        naboutofo.Owner = Me
-        naboutofo.ShowDialog()
+        Dim aboutFrm As New frmAbout
+        aboutFrm.Owner = Me
+        aboutFrm.ShowDialog()
     End Sub
     Private Sub imaLogo_MouseLeftButtonDown(sender As Object, e As System.Windows.Input.MouseButtonEventArgs)
         ExService.ExecgotoUrl("")

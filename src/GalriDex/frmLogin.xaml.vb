@@ -46,11 +46,10 @@ Public Class frmLogin
                                              End If
                                              modstd.WriteLog("获取登录成功" & e.Result)
                                              Try
-                                                 Dim currentpage As String = e.Result
                                                  ' The service returns failures as plain text. Only a
                                                  ' reply starting with "{" is read as account JSON,
                                                  ' and any other text goes to the banner as it is.
-                                                 If Not currentpage.StartsWith("{") Then
+                                                 If Not e.Result.StartsWith("{") Then
                                                      SetError(e.Result)
                                                      Exit Sub
                                                  End If

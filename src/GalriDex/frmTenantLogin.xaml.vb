@@ -26,12 +26,11 @@ Public Class frmTenantLogin
                                                  SetError(e.Error.Message)
                                                  Exit Sub
                                              End If
-                                             Dim currentpage As String = e.Result
                                              ' As in frmLogin, only a reply starting with "{"
                                              ' counts as success, and any other text is shown as
                                              ' the error. The reply is never parsed and nothing is
                                              ' saved, so this window only re-checks the password.
-                                             If Not currentpage.StartsWith("{") Then
+                                             If Not e.Result.StartsWith("{") Then
                                                  SetError(e.Result)
                                                  Exit Sub
                                              End If
@@ -55,7 +54,7 @@ Public Class frmTenantLogin
     Private Sub HideError()
         [error].Visibility = Windows.Visibility.Collapsed
     End Sub
-    Private Sub frmLogin_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub frmTenantLogin_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         ' Focus moves straight to the password box. The GotFocus handler then selects any text
         ' already there.
         tbPWD.Focus()

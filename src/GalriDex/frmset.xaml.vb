@@ -1,6 +1,6 @@
 Partial Class frmSet
     Public reValue As Boolean = False
-    Private Sub frmLogin_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
+    Private Sub frmSet_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
 
     End Sub
 
