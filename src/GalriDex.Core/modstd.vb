@@ -12,9 +12,8 @@ Public Module modstd
     ''' <param name="url"></param>
     ''' <remarks></remarks>
     Public Sub OpenUrl(url As String)
-        Dim proc As System.Diagnostics.Process
         Try
-            proc = System.Diagnostics.Process.Start(url)
+            System.Diagnostics.Process.Start(url)
         Catch ex As Exception
 
         End Try
@@ -23,8 +22,7 @@ Public Module modstd
 
     Public Function GetMacCode() As String
         Try
-            Dim mac As String = FingerPrint.getShortValue_NoMac() '  获取机器码   
-            Return mac
+            Return FingerPrint.getShortValue_NoMac() '  获取机器码
         Catch ex As Exception
             Return ""
         End Try

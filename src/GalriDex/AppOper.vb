@@ -4,7 +4,6 @@ Imports System.Diagnostics
 
 Public Class AppOper
     Public Shared Function isInstall(app As Client_App) As Boolean
-        Dim isApp As Boolean = False
         Dim InstallTag, TargetDir As String
         Select Case app.AppCode
             Case "NorreLix_WebC"
@@ -33,19 +32,15 @@ Public Class AppOper
 
 
         If app.AppCode.StartsWith("GalriDex") Then
-            Dim tPath As String = Environment.SystemDirectory
-            Dim prs As Process = Process.Start(tPath & "\\msiexec.exe", String.Format("/i ""{0}"" /qn installdir=""{1}""", installFile.Replace("/", "\") & "\setup.msi", modstd.AppPath & "\ClientApps\" & app.AppCode))
+            Dim prs As Process = Process.Start(Environment.SystemDirectory & "\msiexec.exe", String.Format("/i ""{0}"" /qn installdir=""{1}""", installFile.Replace("/", "\") & "\setup.msi", modstd.AppPath & "\ClientApps\" & app.AppCode))
 
             prs.WaitForExit()
         End If
     End Sub
 
     Public Shared Sub UnInstallApp(app As Client_App)
-        Dim removeEnd As Boolean = False
-
         If app.AppCode.StartsWith("GalriDex") Then
-            Dim tPath As String = Environment.SystemDirectory
-            Dim prs As Process = Process.Start(tPath & "\\msiexec.exe", "/x {" & app.APPID.ToString.ToUpper & "} /qn")
+            Dim prs As Process = Process.Start(Environment.SystemDirectory & "\msiexec.exe", "/x {" & app.APPID.ToString.ToUpper & "} /qn")
             prs.WaitForExit()
         End If
 
@@ -64,7 +59,7 @@ Public Class AppOper
 
                 If RegOper.isExistPath("Software\TorraNex\" & app.AppCode) Then
                     Dim Target As String = RegOper.GetRegValue("Software\TorraNex\" & app.AppCode, "TargetDir")
-                    Dim prs As Process = Process.Start(Target)
+                    Process.Start(Target)
                 Else
                     System.Windows.MessageBox.Show(app.APPName & "运行出错，找不到安装信息")
                 End If

@@ -70,7 +70,7 @@ Partial Public Class BannerButton
         DataContext = Data
         ' Bound as a resource reference by key, so the icon tracks the resource dictionary. A null
         ' pData throws on the line above.
-        SetResourceReference(ImgSourceProperty, CType(pData.imgKey, Object))
+        SetResourceReference(ImgSourceProperty, pData.imgKey)
     End Sub
     Private Sub Layout_MouseEnter(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseEventArgs)
         ' A checked button keeps its full highlight. Hover must not drop it to the 0.5 MouseOver

@@ -94,9 +94,8 @@ Class MainWindow
     ''' through MainWindow_Closing, which either ends the app or hides the window.
     ''' </summary>
     Private Sub MainWindow_StateChanged(sender As Object, e As System.EventArgs) Handles Me.StateChanged
-        Dim windowState As WindowState = Me.WindowState
         If setInfo.isOnTaskBar = False Then
-            If windowState = WindowState.Minimized Then
+            If Me.WindowState = WindowState.Minimized Then
                 Me.WindowState = Windows.WindowState.Normal
                 Me.Close()
             End If
@@ -353,7 +352,7 @@ Class MainWindow
         frmLogin.Owner = Me
         If frmLogin.ShowDialog = True Then
             If frmLogin.reValue = True Then
-                ExService.ExecgotoUrl("/MyPackage/ToPA?stid=" + t_stid.ToString)
+                ExService.ExecgotoUrl("/MyPackage/ToPA?stid=" + t_stid)
             End If
         End If
     End Sub

@@ -54,9 +54,7 @@ Public Class frmLogin
                                                      Exit Sub
                                                  End If
                                                  modstd.WriteLog("正在执行登录信息序列化")
-                                                 Dim AInfo As Core.AccountInfo
-                                                 Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
-                                                 AInfo = serializer.Deserialize(Of Core.AccountInfo)(e.Result)
+                                                 Dim AInfo As Core.AccountInfo = New JavaScriptSerializer().Deserialize(Of Core.AccountInfo)(e.Result)
                                                  modstd.WriteLog("登录信息序列化成功")
                                                  modstd.WriteLog("正在处理登录密码")
                                                  ' A password already wrapped in "^*" and "#!" came
